@@ -11,8 +11,11 @@ Public Class ServiceButtonTests
     Sub Dispose() Implements IDisposable.Dispose
         CloseForms()
         Environment.SetEnvironmentVariable("SERVICES_DIR", services)
-        Dim service As New ServiceController("WBCsvc")
-        If service.Status = ServiceControllerStatus.Running Then service.Stop()
+        ' Stops the service if it still runs.
+        Try
+            Call New ServiceController("WBCsvc").Stop()
+        Catch ex As InvalidOperationException
+        End Try
     End Sub
 
     ''' <summary>The service's event log entries after the first ones skipped, from the files that Mono writes.</summary>
