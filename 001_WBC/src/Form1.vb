@@ -133,9 +133,9 @@ Public Class Form1
             ElseIf do_what = 3 Then
                 connect_shutdown()
             ElseIf do_what = 4 Then
-                connect_manual_off()
-            ElseIf do_what = 5 Then
                 connect_manual_on()
+            ElseIf do_what = 5 Then
+                connect_manual_off()
             End If
         End If
 
