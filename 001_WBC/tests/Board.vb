@@ -1,4 +1,3 @@
-Imports System.Diagnostics
 Imports System.IO
 Imports System.Threading
 
@@ -79,6 +78,6 @@ Module Board
 
     ''' <summary>What the board stand-in has received so far.</summary>
     Function Received() As String
-        Return IO.File.ReadAllText("board.log")
+        Return IO.File.ReadAllText(Path.Combine(RunFolder, "board.log"))
     End Function
 End Module

@@ -1,4 +1,3 @@
-Imports System.Diagnostics
 Imports System.IO
 
 ''' <summary>The buttons against the board stand-in on COM5.</summary>

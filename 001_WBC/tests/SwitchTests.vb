@@ -1,5 +1,3 @@
-Imports System.Diagnostics
-
 ''' <summary>WBC.exe started with a switch, against the board stand-in on COM5.</summary>
 Public Class SwitchTests
     <Theory>

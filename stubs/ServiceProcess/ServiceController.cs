@@ -42,6 +42,7 @@ namespace System.ServiceProcess
             }
         }
 
+        // Reading Exe throws where the service is not installed.
         public ServiceControllerStatus Status =>
             Exe != null && Pid() > 0 ? ServiceControllerStatus.Running : ServiceControllerStatus.Stopped;
 

@@ -1,4 +1,5 @@
-Public Class ScanPortsTests
+''' <summary>Form1 without a board: the port list and the window.</summary>
+Public Class FormTests
     Implements IDisposable
 
     Sub Dispose() Implements IDisposable.Dispose
@@ -15,5 +16,14 @@ Public Class ScanPortsTests
         Find(Of Button)(form, "btn_scanports").PerformClick()
         Assert.Equal({"none", "WBC USB Serial (COM5)", "WBC Bootloader (COM9)"}, portlist.Items.Cast(Of String)())
         Assert.Equal("WBC USB Serial (COM5)", portlist.SelectedItem)
+    End Sub
+
+    <Fact>
+    Sub TopmostKeepsTheWindowOnTop()
+        Dim form As Form1 = OpenForm()
+        Find(Of CheckBox)(form, "CB_topmost").Checked = True
+        Assert.True(form.TopMost)
+        Find(Of CheckBox)(form, "CB_topmost").Checked = False
+        Assert.False(form.TopMost)
     End Sub
 End Class
