@@ -20,14 +20,14 @@ namespace System.Management
 
         public ManagementObjectCollection Get()
         {
-            var m = Regex.Match(query, @"^\s*SELECT\s+\*\s+FROM\s+(\w+)(?:\s+WHERE\s+Name\s+LIKE\s+'(.*)')?\s*$", RegexOptions.IgnoreCase);
+            var m = Regex.Match(query, @"^\s*SELECT\s+\*\s+FROM\s+(\w+)\s+WHERE\s+Name\s+LIKE\s+'(.*)'\s*$", RegexOptions.IgnoreCase);
             if (!m.Success)
                 throw new ArgumentException("Unsupported query: " + query);
             var file = Environment.GetEnvironmentVariable("PNP_ENTITIES");
             var names = !m.Groups[1].Value.Equals("Win32_PnPEntity", StringComparison.OrdinalIgnoreCase)
                 || string.IsNullOrEmpty(file) || !File.Exists(file) ? new string[0] : File.ReadAllLines(file);
-            var like = m.Groups[2].Success ? Like(m.Groups[2].Value) : null;
-            return new ManagementObjectCollection(names.Where(n => n.Length > 0 && (like == null || like.IsMatch(n)))
+            var like = Like(m.Groups[2].Value);
+            return new ManagementObjectCollection(names.Where(n => n.Length > 0 && like.IsMatch(n))
                 .Select(n => new ManagementObject(n)).ToList());
         }
 
