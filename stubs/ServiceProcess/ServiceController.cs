@@ -50,6 +50,8 @@ namespace System.ServiceProcess
         {
             if (Status == ServiceControllerStatus.Running)
                 throw new InvalidOperationException("An instance of the service is already running.");
+            // mono-service won't start beside a lock file that a killed instance left.
+            File.Delete(LockFile);
             Run("mono-service", "-l:\"" + LockFile + "\" -d:\"" + Environment.CurrentDirectory + "\" \"" + Exe + "\"");
         }
 
