@@ -336,17 +336,19 @@ Public Class Form1
             If BgWorker_Radio.CancellationPending Then
                 Exit While
             Else
+                Monitor.Enter(dataLock)
                 Dim idx As Integer = dataByts.IndexOf(LF)
+                Monitor.Exit(dataLock)
                 If (idx >= 0) Then
                     Dim ret As String
-                    Monitor.Enter(dataLock)
-                    ' Code page 28591 maps each byte to one char. The count is idx - 1, so the
-                    ' byte just before the LF is left out of the string.
-                    ret = New String(Encoding.GetEncoding(28591).GetChars(dataByts.ToArray, 0, idx - 1))
-                    ' Removes the line together with its LF. Bytes after it stay in the buffer for
-                    ' the next line.
-                    dataByts.RemoveRange(0, idx + 1)
-                    Monitor.Exit(dataLock)
+                    SyncLock dataLock
+                        ' Code page 28591 maps each byte to one char. The count is idx - 1, so the
+                        ' byte just before the LF is left out of the string; an empty line gives "".
+                        ret = New String(Encoding.GetEncoding(28591).GetChars(dataByts.ToArray, 0, Math.Max(idx - 1, 0)))
+                        ' Removes the line together with its LF. Bytes after it stay in the buffer for
+                        ' the next line.
+                        dataByts.RemoveRange(0, idx + 1)
+                    End SyncLock
                     BgWorker_Radio.ReportProgress(1, ret)
                 Else
                     ' Cancellation is only checked after this wait returns, that is, after more
@@ -460,15 +462,21 @@ Public Class Form1
         tmr_send.Start()
     End Sub
     Private Sub btn_svc_Click(sender As Object, e As EventArgs) Handles btn_svc.Click
-        If btn_svc.Text.Contains("start") Then
-            btn_svc.Text = "stop WBCsvc"
-            btn_connect.Enabled = False
-            scWBCsvc.Start()
-        Else
-            btn_svc.Text = "start WBCsvc"
-            btn_connect.Enabled = True
-            scWBCsvc.Stop()
-        End If
+        ' Without admin rights, or when the service can't change state, the call throws and the
+        ' button stays as it was.
+        Try
+            If btn_svc.Text.Contains("start") Then
+                scWBCsvc.Start()
+                btn_svc.Text = "stop WBCsvc"
+                btn_connect.Enabled = False
+            Else
+                scWBCsvc.Stop()
+                btn_svc.Text = "start WBCsvc"
+                btn_connect.Enabled = True
+            End If
+        Catch ex As Exception
+            MessageBox.Show(ex.Message & Environment.NewLine, "Fehler!", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End Try
     End Sub
     Private Sub tmr_wd_Tick(sender As Object, e As EventArgs) Handles tmr_wd.Tick
         connect_wd()

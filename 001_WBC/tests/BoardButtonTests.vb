@@ -80,8 +80,26 @@ Public Class BoardButtonTests
     End Sub
 
     <Fact>
+    Sub AnEmptyLineBeforeTheReplyIsPassedOver()
+        File.WriteAllText(Path.Combine(RunFolder, "reply.txt"), vbLf & "yippy" & vbCrLf)
+        File.Delete(Path.Combine(RunFolder, "COM8"))
+        Using board As Process = Process.Start(New ProcessStartInfo("socat", "PTY,link=COM8,rawer ""SYSTEM:head -c 5 >/dev/null; cat reply.txt; sleep 20""") With {
+            .UseShellExecute = False, .WorkingDirectory = RunFolder})
+            PumpUntil(Function() File.Exists(Path.Combine(RunFolder, "COM8")), 5)
+            Try
+                Dim form As Form1 = Connect("WBC USB Serial (COM8)")
+                Find(Of Button)(form, "btn_hello").PerformClick()
+                Assert.True(PumpUntil(Function() form.Controls("lbl_success").Visible, 5))
+            Finally
+                board.Kill()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Sub NoReplyWritesFourTimesThenShowsComError()
         Dim written As String = Path.Combine(RunFolder, "silent.log")
+        File.Delete(Path.Combine(RunFolder, "COM6"))
         Using silent As Process = Process.Start(New ProcessStartInfo("socat", "-u PTY,link=COM6,rawer CREATE:silent.log") With {
             .UseShellExecute = False, .WorkingDirectory = RunFolder})
             PumpUntil(Function() File.Exists(Path.Combine(RunFolder, "COM6")), 5)

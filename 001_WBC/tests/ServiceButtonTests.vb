@@ -10,9 +10,11 @@ Public Class ServiceButtonTests
     Sub Dispose() Implements IDisposable.Dispose
         CloseForms()
         Environment.SetEnvironmentVariable("SERVICES_DIR", services)
-        ' Stops the service if it still runs.
+        ' Stops the service if it still runs, and waits for it to end.
         Try
-            Call New ServiceController("WBCsvc").Stop()
+            Dim service As New ServiceController("WBCsvc")
+            service.Stop()
+            PumpUntil(Function() service.Status = ServiceControllerStatus.Stopped, 10)
         Catch ex As InvalidOperationException
         End Try
     End Sub
@@ -47,6 +49,19 @@ Public Class ServiceButtonTests
         Find(Of Button)(form, "btn_svc").PerformClick()
         Assert.Equal("start WBCsvc", button.Text)
         Assert.True(PumpUntil(Function() Logged(before).Contains("Stopping WBCsvc"), 10))
+    End Sub
+
+    <Fact>
+    Sub AStartThatFailsShowsTheErrorBoxAndKeepsTheButton()
+        Dim form As Form1 = OpenForm("WBC USB Serial (COM5)")
+        Dim service As New ServiceController("WBCsvc")
+        service.Start()
+        Assert.True(PumpUntil(Function() service.Status = ServiceControllerStatus.Running, 10))
+        Dim shown As List(Of String) = CloseBox("Fehler!")
+        Find(Of Button)(form, "btn_svc").PerformClick()
+        Assert.Equal({"Fehler!"}, shown)
+        Assert.Equal("start WBCsvc", form.Controls("btn_svc").Text)
+        Assert.True(form.Controls("btn_connect").Enabled)
     End Sub
 
     <Fact>

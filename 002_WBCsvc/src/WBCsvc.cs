@@ -250,6 +250,7 @@ namespace WBCsvc
                 }
                 catch (Exception ex)
                 {
+                    EventLog1.WriteEntry("Error:\r\n" + ex.Message.ToString());
                 }
             }
         }
@@ -259,7 +260,9 @@ namespace WBCsvc
         {
             while (!BgWorker_Radio.CancellationPending)
             {
-                int pos = dataByts.IndexOf(LF);
+                int pos;
+                lock (dataLock)
+                    pos = dataByts.IndexOf(LF);
                 if (pos >= 0)
                 {
                     string s;
