@@ -83,6 +83,8 @@ namespace WBCsvc.Tests
         [Fact]
         public void NoReplyLogsFourPingsThenComError()
         {
+            // A socat that was killed leaves its link, which may lead to another pty.
+            File.Delete(Path.Combine(RunFolder, "COM6"));
             using (var silent = Process.Start(new ProcessStartInfo("socat", "-u PTY,link=COM6,rawer OPEN:/dev/null")
                    { UseShellExecute = false, WorkingDirectory = RunFolder }))
             {
