@@ -64,7 +64,7 @@ namespace WBCsvc
             BgWorker_Radio.WorkerSupportsCancellation = true;
             BgWorker_Radio.RunWorkerAsync();
 
-            if ((comport ?? "") != (string.Empty ?? ""))
+            if (comport != string.Empty)
             {
                 var serportalarm = SerialPort1;
                 serportalarm.PortName = comport;
@@ -130,7 +130,7 @@ namespace WBCsvc
                 }
             }
 
-            if ((comport ?? "") == (string.Empty ?? ""))
+            if (comport == string.Empty)
             {
                 EventLog1.WriteEntry("WBC not found!");
                 // This stops the service when no device is found, even while OnStart is still
@@ -189,7 +189,7 @@ namespace WBCsvc
                     snd_cntr += 1;
                     SerialPort1.Write(snd_str);
 
-                    if ((snd_str ?? "") == "ping?")
+                    if (snd_str == "ping?")
                         EventLog1.WriteEntry("sending ping #" + snd_cntr + " of 4 to WBC");
                 }
                 else
@@ -208,7 +208,7 @@ namespace WBCsvc
                     EventLog1.WriteEntry("WBC reply: pong :)");
                 else if (reply_msg == 6)
                 {
-                    if ((fw_reply ?? "") != (string.Empty ?? ""))
+                    if (fw_reply != string.Empty)
                     {
                         EventLog1.WriteEntry("WBC hw/fw info: " + fw_reply);
                         fw_reply = "";
