@@ -6,7 +6,6 @@ using System.IO.Ports;
 using System.Management;
 using System.Text;
 using System.Threading;
-using Microsoft.VisualBasic.CompilerServices;
 
 namespace WBCsvc
 {
@@ -66,16 +65,14 @@ namespace WBCsvc
 
             if (comport != string.Empty)
             {
-                var serportalarm = SerialPort1;
-                serportalarm.PortName = comport;
+                SerialPort1.PortName = comport;
                 // Code page 28591 passes every byte value through as a single char in both
                 // directions.
-                serportalarm.Encoding = System.Text.Encoding.GetEncoding(28591);
-                serportalarm.Parity = Parity.None;
-                serportalarm.StopBits = StopBits.One;
-                serportalarm.DataBits = 8;
-                serportalarm.BaudRate = 115200;
-                serportalarm = null;
+                SerialPort1.Encoding = Encoding.GetEncoding(28591);
+                SerialPort1.Parity = Parity.None;
+                SerialPort1.StopBits = StopBits.One;
+                SerialPort1.DataBits = 8;
+                SerialPort1.BaudRate = 115200;
 
                 try
                 {
@@ -85,7 +82,7 @@ namespace WBCsvc
                 }
                 catch (Exception ex)
                 {
-                    EventLog1.WriteEntry("Error:\r\n" + ex.Message.ToString());
+                    EventLog1.WriteEntry("Error:\r\n" + ex.Message);
                 }
             }
 
@@ -113,18 +110,18 @@ namespace WBCsvc
         {
             var searcher = new ManagementObjectSearcher("root\\cimv2", "SELECT * FROM Win32_PnPEntity WHERE Name LIKE 'WBC%(COM%'");
 
-            var apt = searcher.Get();
+            var devices = searcher.Get();
 
-            if ((apt.Count > 0))
+            if (devices.Count > 0)
             {
-                foreach (ManagementObject mo in apt)
+                foreach (ManagementObject mo in devices)
                 {
-                    if (Conversions.ToString(mo.Properties["Name"].Value).StartsWith("WBC USB"))
+                    if (mo.Properties["Name"].Value.ToString().StartsWith("WBC USB"))
                     {
                         // The port name is taken from the text inside the parentheses; for example
                         // "WBC USB Serial (COM3)" gives "COM3". If several devices match, the last
                         // one wins.
-                        comport = Conversions.ToString(mo.Properties["Name"].Value).Split(new[] { '(' }[0])[1].Replace(")", "");
+                        comport = mo.Properties["Name"].Value.ToString().Split('(')[1].Replace(")", "");
                         EventLog1.WriteEntry("WBC found: " + comport);
                     }
                 }
@@ -233,24 +230,23 @@ namespace WBCsvc
         private void SerialPort1_DataReceived(object sender, SerialDataReceivedEventArgs e)
         {
             int bytes = SerialPort1.BytesToRead;
-            if ((bytes > 0))
+            if (bytes > 0)
             {
-                // bytes - 1 + 1 is simply bytes.
-                var buffter = new byte[bytes - 1 + 1];
+                var buffer = new byte[bytes];
                 try
                 {
-                    bytes = SerialPort1.Read(buffter, 0, buffter.Length);
+                    bytes = SerialPort1.Read(buffer, 0, buffer.Length);
                     // Read can return fewer bytes than BytesToRead reported, so the buffer is
                     // trimmed to avoid queuing trailing zeros.
-                    if (bytes < buffter.Length)
-                        Array.Resize(ref buffter, bytes);
+                    if (bytes < buffer.Length)
+                        Array.Resize(ref buffer, bytes);
                     lock (dataLock)
-                        dataByts.AddRange(buffter);
+                        dataByts.AddRange(buffer);
                     dataAvailable.Set();
                 }
                 catch (Exception ex)
                 {
-                    EventLog1.WriteEntry("Error:\r\n" + ex.Message.ToString());
+                    EventLog1.WriteEntry("Error:\r\n" + ex.Message);
                 }
             }
         }
