@@ -27,9 +27,7 @@ namespace WBCsvc
         [DebuggerNonUserCode()]
         public static void Main()
         {
-            System.ServiceProcess.ServiceBase[] ServicesToRun = null;
-
-            ServicesToRun = new System.ServiceProcess.ServiceBase[] { new WBCsvc() };
+            System.ServiceProcess.ServiceBase[] ServicesToRun = new System.ServiceProcess.ServiceBase[] { new WBCsvc() };
             Run(ServicesToRun);
         }
 

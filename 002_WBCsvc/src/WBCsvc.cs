@@ -11,15 +11,15 @@ namespace WBCsvc
 {
     public partial class WBCsvc
     {
-        public WBCsvc() : base()
+        public WBCsvc()
         {
             InitializeComponent();
             // Add any initialization after the InitializeComponent() call
-            EventLog1 = new System.Diagnostics.EventLog();
+            EventLog1 = new EventLog();
             // Creating an event source requires administrative rights, and a new source may not be
             // usable until the next process start.
-            if ((!System.Diagnostics.EventLog.SourceExists("WBC")))
-                System.Diagnostics.EventLog.CreateEventSource("WBC", "WBCsvcLog");
+            if (!EventLog.SourceExists("WBC"))
+                EventLog.CreateEventSource("WBC", "WBCsvcLog");
 
             EventLog1.Source = "WBC";
             EventLog1.Log = "WBCsvcLog";
