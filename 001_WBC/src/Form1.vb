@@ -148,7 +148,7 @@ Public Class Form1
         ' WMI LIKE uses % as a wildcard. This matches names such as "WBC USB ... (COM5)".
         Dim win32usb As New ManagementObjectSearcher("root\cimv2", "SELECT * FROM Win32_PnPEntity WHERE Name LIKE 'WBC%(COM%'")
         Dim devices As ManagementObjectCollection
-        Dim portname As Integer
+        Dim portindex As Integer
         devices = win32usb.Get
         If devices.Count > 0 Then
             For Each device As ManagementObject In devices
@@ -160,9 +160,9 @@ Public Class Form1
                     comport = CStr(device.Properties("Name").Value).Split("(")(1).Replace(")", "")
                 End If
             Next
-            portname = portlist.FindString("WBC ", 0)
-            If (portname <> ListBox.NoMatches) Then
-                portlist.SetSelected(portname, True)
+            portindex = portlist.FindString("WBC ", 0)
+            If (portindex <> ListBox.NoMatches) Then
+                portlist.SetSelected(portindex, True)
             End If
         End If
     End Sub
