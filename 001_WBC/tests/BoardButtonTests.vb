@@ -61,6 +61,8 @@ Public Class BoardButtonTests
         Dim form As Form1 = Connect()
         Assert.True(Send(form, "btn_ping", "ping?", Function() form.Controls("lbl_success").Visible))
         Assert.Equal("Pong!", form.Controls("lbl_success").Text)
+        Assert.True(PumpUntil(Function() Not form.Controls("lbl_success").Visible, 10))
+        Assert.Equal("Success!", form.Controls("lbl_success").Text)
     End Sub
 
     <Fact>
